@@ -333,7 +333,7 @@ Partial Public Class Form1
 
         ' Because of OrElse, WyborBazy is not called when loading the flag images fails. Either
         ' failure closes Sfera or the SQL connection and ends the process.
-        If Not LoadImagesFlagaStatus() OrElse Not WyborBazy() Then
+        If Not LoadImagesFlagaStatus() OrElse Not WyborBazy(False) Then
             ' zamykanie programu
             If Not OSF Is Nothing Then
                 OSF.ZamknijSfera(True)

@@ -11,9 +11,6 @@ Partial Public Class Form1
 
 #Region "Deklaracje Ogólne"
 
-    Friend opc_GrupaTw, opc_CechaTw, opc_GrupaKh, opc_CechaKh, opc_RodzajTw,
-        opc_Magazyny As Wybor_Opcji
-
 #End Region
 
 #Region "Inicjalizacja programu"

@@ -188,7 +188,7 @@ Partial Public Class Form1
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
         End With
 
-        With dgv_dok.Columns("kat_Nazwa")
+        With dgv_dok.Columns("kat_nazwa")
             .Visible = Pojedynczy
             .HeaderText = "Kategoria"
             .FillWeight = 60

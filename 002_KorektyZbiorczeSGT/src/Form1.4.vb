@@ -388,12 +388,12 @@ Partial Public Class Form1
         ' falls back to the current directory.
         PlikPomocy = System.IO.Path.GetDirectoryName(Environment.GetCommandLineArgs()(0).Replace("""", "").Replace("""", "").Replace("""", "").Trim)
         If String.IsNullOrEmpty(PlikPomocy) Then PlikPomocy = Environment.CurrentDirectory
-        PlikPomocy += "\Instrukcja_do_KorektyZbiorczeSGT.pdf"
+        PlikPomocy = IO.Path.Combine(PlikPomocy, "Instrukcja_do_KorektyZbiorczeSGT.pdf") ' Mono: "\" nie jest separatorem ścieżki
         ' Paths of 250 characters or more are reported and not opened.
         If PlikPomocy.Length < 250 Then
             Try
                 If IO.File.Exists(PlikPomocy) Then
-                    Process.Start(PlikPomocy)
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & PlikPomocy & """") Else Process.Start(PlikPomocy) ' Mono nie otwiera dokumentów przez Process.Start(plik)
                 Else
                     blad("Brak pliku z pomocą")
                 End If

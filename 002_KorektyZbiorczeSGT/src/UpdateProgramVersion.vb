@@ -31,7 +31,7 @@ Public Class UpdateProgramVersion
     Public Sub Init(Url As String, NazwaXml As String, IleDni As Integer, SprawdzajPrzyStarcie As Boolean, MenuPomoc As ToolStripMenuItem,
                     Postep As ToolStripProgressBar, PicNowaWersja As PictureBox, LbStatus As ToolStripStatusLabel, WersjaUprawnien As Integer,
                     WersjaProgramu As Integer, NazwaProgramuGT As String, Licencja As RALSAZALicense)
-        LUrl = Url
+        LUrl = If(Environment.GetEnvironmentVariable("KOREKTY_UPDATE_URL"), Url) ' ustawienie: adres serwera aktualizacji do prób i testów
         LNazwaXml = NazwaXml
         LWersja = WersjaProgramu
         LSprawdzajPrzyStarcie = SprawdzajPrzyStarcie

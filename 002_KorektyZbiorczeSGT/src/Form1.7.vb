@@ -285,9 +285,9 @@ Partial Public Class Form1
 							tdr("WartR") = Math.Round(((tdr("WartN") * Rabat) / 100), 2)
 						Else
 							tdr("Waluta") = "PLN"
-							tdr("WartN") += tdr("WartNP")
-							tdr("WartB") += tdr("WartBP")
-							tdr("WartR") += tdr("WartRP")
+							tdr("WartN") = tdr("WartNP")
+							tdr("WartB") = tdr("WartBP")
+							tdr("WartR") = tdr("WartRP")
 						End If
 					End If
 

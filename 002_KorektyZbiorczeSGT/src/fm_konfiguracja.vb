@@ -647,7 +647,7 @@ Public Class fm_konfiguracja
     Private Sub lk_TworzWlasneFS_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lk_TworzWlasneFS.LinkClicked
         Dim NowePoleId As Integer
         If Not Wspolne_RALSAZA.CzyIstniejePoleWlase(Form1.Myconn.SqlConn, Wspolne_RALSAZA.PolaWlasneTypEnum.Tekst, "Nr korekty zbioczej", {-2, -26, -32, -33, -34, -37}, Nothing) Then
-            NowePoleId = Wspolne_RALSAZA.ZalozPoleWlasne(Form1.Myconn.SqlConn, Wspolne_RALSAZA.PolaWlasneTypEnum.Tekst, "Nr korekty zbioczej", "Faktury sprzedaży", {-2, -26, -32, -33, -34, 37}, False, False, True, 0, -1, "", Nothing) * -1
+            NowePoleId = Wspolne_RALSAZA.ZalozPoleWlasne(Form1.Myconn.SqlConn, Wspolne_RALSAZA.PolaWlasneTypEnum.Tekst, "Nr korekty zbioczej", "Faktury sprzedaży", {-2, -26, -32, -33, -34, -37}, False, False, True, 0, -1, "", Nothing) * -1
             ' The returned ID is negated, so success shows up here as a negative value.
             If NowePoleId < 0 Then
                 Form1.ReloadPolaWlasne()

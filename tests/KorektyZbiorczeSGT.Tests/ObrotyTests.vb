@@ -107,9 +107,11 @@ Public Class ObrotyTests
             FakturyPrzykladu()
             Wylicz(fm)
             Dim dgv As DataGridView = Pole(fm, "dgv_dok")
-            dgv.ClearSelection() : dgv.Rows(1).Selected = True
-            ' Klik w kolumnę zaznaczenia (BETA): odznacza.
-            Wywolaj(fm, "dgv_dok_CellClick", dgv, New DataGridViewCellMouseEventArgs(0, 1, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
+            ' Klik w kolumnę zaznaczenia (BETA) komunikatami myszy okna siatki, jak od użytkownika: wybiera wiersz i odznacza.
+            Dim r As Rectangle = dgv.GetCellDisplayRectangle(dgv.Columns("Zaznacz").Index, 1, False)
+            For Each k As Integer In {&H201, &H202} ' WM_LBUTTONDOWN, WM_LBUTTONUP
+                Wywolaj(dgv, "WndProc", Message.Create(dgv.Handle, k, New IntPtr(1), New IntPtr((r.Y + r.Height \ 2) << 16 Or (r.X + r.Width \ 2))))
+            Next
             Assert.Equal("1200,00 60,00", Sumy(fm))
             CType(Pole(fm, "OdwrocZaznacznieToolStripMenuItem"), ToolStripMenuItem).PerformClick()
             Assert.Equal("500,00 25,00", Sumy(fm))

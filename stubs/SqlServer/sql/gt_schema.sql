@@ -1,6 +1,6 @@
 -- Stand-in: a schema of the Subiekt GT database for this project's tests and tries, created on PostgreSQL.
 -- Runs after compat.sql (as role sa, in the new database); only the columns the program and the new code use.
--- Names are unquoted (lower case in PostgreSQL), types follow the contract's mapping (bit -> boolean, money -> numeric(19,4)...).
+-- Names are unquoted (lower case in PostgreSQL), SQL Server's types map as bit -> boolean, money -> numeric(19,4), datetime -> timestamp, image -> bytea.
 --
 -- Tables only the stand-ins and the new code use (not read by the program's own SQL):
 --   ins_ident          id counters, ido_Wartosc = last id used per table (ido_Nazwa = table name as GT spells it)

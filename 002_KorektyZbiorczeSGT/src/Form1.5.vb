@@ -217,7 +217,7 @@ Partial Public Class Form1
 
         ' Pickers are ended before Init, and only if already initialised, so a repeated call with
         ' a database change starts them fresh.
-        If opc_CechaKh.Zainicjowany Then opc_CechaKh.Zakoncz()
+        If opc_CechaTw.Zainicjowany Then opc_CechaTw.Zakoncz()
         If opc_GrupaTw.Zainicjowany Then opc_GrupaTw.Zakoncz()
         If opc_GrupaKh.Zainicjowany Then opc_GrupaKh.Zakoncz()
         If opc_CechaKh.Zainicjowany Then opc_CechaKh.Zakoncz()
@@ -388,11 +388,11 @@ Partial Public Class Form1
                 SQLW += "(SELECT TOP 1 wzd_WzorzecId FROM dbo.wy_WzDomyslny WHERE wzd_Typ=128) As PZ, " + _
                            "(SELECT TOP 1 wzd_WzorzecId FROM dbo.wy_WzDomyslny WHERE wzd_Typ=121) As WZ"
                 If sql_Select(Myconn.SqlConn, True, DtWzorzec, SQLW, "Błąd odczytu danych domyślnych wzorców wydruku", Nothing, 1500, Nothing) AndAlso DtWzorzec.Rows.Count = 1 Then
-                    sWID = CInt(DtWzorzec.Rows(0)("Naglowek"))
-                    sIDN = CInt(DtWzorzec.Rows(0)("KP"))
-                    sIDP = CInt(DtWzorzec.Rows(0)("KW"))
-                    sNazWzo_Wew = CInt(DtWzorzec.Rows(0)("PZ"))
-                    NazWyDr = CInt(DtWzorzec.Rows(0)("WZ"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("Naglowek")) Then sWID = CInt(DtWzorzec.Rows(0)("Naglowek"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("KP")) Then sIDN = CInt(DtWzorzec.Rows(0)("KP"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("KW")) Then sIDP = CInt(DtWzorzec.Rows(0)("KW"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("PZ")) Then sNazWzo_Wew = CInt(DtWzorzec.Rows(0)("PZ"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("WZ")) Then NazWyDr = CInt(DtWzorzec.Rows(0)("WZ"))
                 End If
 
                 ' The new ids are taken within the same transaction as the inserts.

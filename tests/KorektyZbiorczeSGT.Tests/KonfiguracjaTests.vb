@@ -49,6 +49,8 @@ Public Class KonfiguracjaTests
             Assert.Contains(odp.Komunikaty, Function(m) m.Contains("Kategoria Wyeksportowany jest już założona"))
             Assert.True(CBool(Pole(k, "UruchomPonownie")))
 
+            ' Baza bez domyślnego nagłówka wydruku: wzorzec bez nagłówka (NULL).
+            Wartosc(pol, "DELETE FROM dbo.wy_Naglowek")
             CType(Pole(k, "DodajWzorzecWydrukuKorektyToolStripMenuItem"), ToolStripMenuItem).PerformClick()
             Assert.Contains(odp.Komunikaty, Function(m) m.Contains("Dodanow nowy wzorzec wydruku"))
 
@@ -65,7 +67,8 @@ Public Class KonfiguracjaTests
 
         Assert.Equal(1, CInt(Wartosc(pol, "SELECT COUNT(*) FROM dbo.tw__Towar WHERE tw_Symbol='USL_RABATOBR' AND tw_Nazwa='Rabat za wykonany obrót'")))
         Assert.Equal(2, CInt(Wartosc(pol, "SELECT COUNT(*) FROM dbo.fl__Flagi WHERE flg_Numer=3 AND flg_IdGrupy IN (4,5) AND flg_Text='Skorygowany zbiorczo dokument'")))
-        Assert.Equal(1, CInt(Wartosc(pol, "SELECT COUNT(*) FROM dbo.wy_Wzorzec W JOIN dbo.wy_WzPowiazany P ON P.wpw_IdWzorca=W.wzw_Id JOIN dbo.wy_Plik F ON F.wpl_WzorzecId=W.wzw_Id WHERE wzw_Nazwa='Korekta zbiorcza RALSAZA z dokumentami korygowanymi'")))
+        Assert.Equal(1, CInt(Wartosc(pol, "SELECT COUNT(*) FROM dbo.wy_Wzorzec W JOIN dbo.wy_WzPowiazany P ON P.wpw_IdWzorca=W.wzw_Id JOIN dbo.wy_Plik F ON F.wpl_WzorzecId=W.wzw_Id WHERE wzw_Nazwa='Korekta zbiorcza RALSAZA z dokumentami korygowanymi' AND wzw_NaglowekRaportuId IS NULL")))
+        Assert.Equal(1, CInt(Wartosc(pol, "SELECT COUNT(*) FROM dbo.pw_Pole WHERE pwp_Nazwa='Nr korekty zbioczej' AND pwp_TypObiektu=-37")))
         Using c As New SqlConnection(pol)
             c.Open()
             Dim konf As New Konfiguracja_RALSAZA(c, 1, Form1.ProgramNumer, Nothing)

@@ -346,7 +346,9 @@ Partial Public Class Form1
             ch_FakturyZKorektami.Checked = False
             bt_wylicz_Click(Nothing, Nothing)
 
-            If TestOK Then
+            If WystawParametr = -2 Then
+                TipShowUni(bt_Wystaw, ToolTip1, "Przerwano", True, 1.5D)
+            ElseIf TestOK Then
                 TipShowUni(bt_Wystaw, ToolTip1, "Gotowe. Uwaga były błedy", True, 1.5D)
             Else
                 TipShowUni(bt_Wystaw, ToolTip1, "Gotowe", True, 1.5D)

@@ -276,10 +276,10 @@ Partial Public Class Form1
             SS1.Refresh()
             Application.DoEvents()
 
+            ' The current warehouse is remembered and set back once the correction has been
+            ' closed, also after an error or a stop.
+            Dim idmg As Integer = OSF.MagazynId()
             Try
-                ' The current warehouse is remembered and set back once the correction has been
-                ' closed.
-                Dim idmg As Integer = OSF.MagazynId()
                 OSF.UstawMagazyn(MagazynIdDokumentu)
                 oDok = OSF.DokManager().DodajKFSn()
                 oDok.DataWystawienia = DataKorekty
@@ -302,6 +302,7 @@ Partial Public Class Form1
                         If ZbiorczeWystKFS Then
                             If JR.Utils.GUI.Forms.FlexibleMessageBox.Show("<c>Wystąpił błąd podczas automatycznego pobierania kursów waluty" + KhNazwa + "<cr>Opis błędu: " + ex.Message + "<cr><cr><b>Czy przerwać wystawianie korekt ?", "Pytanie", MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
                                 oDok.Zamknij()
+                                OSF.UstawMagazyn(idmg)
                                 Return -2
                             End If
                         Else
@@ -530,6 +531,8 @@ Partial Public Class Form1
             Catch ex As System.Exception
                 blad("Błąd wystawienia korekty" + KhNazwa, ex, Nothing, Nothing)
                 KsiegujKorekte = False
+                If oDok IsNot Nothing Then oDok.Zamknij()
+                OSF.UstawMagazyn(idmg)
             End Try
         End If
 

@@ -282,7 +282,7 @@ Partial Public Class Form1
             Me.WindowState = FormWindowState.Maximized
         Else
             Me.Size = New Drawing.Size(If(Me.Size.Width < ekran_80Szerokosc, ekran_80Szerokosc, Me.Size.Width), If(Me.Size.Height < ekran_80Wysokosc, ekran_80Wysokosc, Me.Size.Height))
-            Me.Location = New Drawing.Point(CInt(Int((aktualny_ekran.Width - Me.Size.Width) / 2)), CInt(Int((aktualny_ekran.Height - Me.Size.Height) / 2)))
+            Me.Location = New Drawing.Point(aktualny_ekran.X + CInt(Int((aktualny_ekran.Width - Me.Size.Width) / 2)), aktualny_ekran.Y + CInt(Int((aktualny_ekran.Height - Me.Size.Height) / 2)))
         End If
 
         'Aktualizacja

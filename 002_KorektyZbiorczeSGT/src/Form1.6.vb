@@ -28,9 +28,9 @@ Partial Public Class Form1
             s(1) = "CREATE VIEW dbo.ralsaza_KFSzbiorcze AS " + NewLine(1)
             ' For each document K, the view lists the distinct numbers of the documents linked to
             ' it in ralsaza_LogKomunikacji. FOR XML PATH('') joins those rows into one string,
-            ' and STUFF removes its first character.
+            ' and STUFF removes its leading ", " separator.
             s(1) += "SELECT dok_id, (SELECT DISTINCT STUFF ((SELECT ', '+dok_NrPelny FROM (SELECT DISTINCT dok_NrPelny FROM dbo.ralsaza_LogKomunikacji G LEFT JOIN dbo.dok__Dokument D ON D.dok_id=G.glg_iParam1 WHERE G.glg_PrgId=50 AND G.glg_Rodzaj=1 AND G.glg_Status=1 AND G.glg_DokId=K.dok_id) as B " + NewLine(1)
-            s(1) += "						  FOR XML PATH('')),1,1,''))  as SKorygowane  FROM dbo.dok__Dokument K"
+            s(1) += "						  FOR XML PATH('')),1,2,''))  as SKorygowane  FROM dbo.dok__Dokument K"
             ' ile becomes 1 only when the whole batch in s succeeds. The drop runs before the
             ' create because CREATE VIEW fails if the name is already taken.
             If sql_Exec(Myconn.SqlConn, True, s, "Błąd dodania widoku wydruku do bazy danych") Then ile = 1

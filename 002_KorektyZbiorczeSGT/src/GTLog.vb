@@ -261,13 +261,16 @@ Public Class GTLogDB
         Dim Stru As System.IO.Compression.DeflateStream
         Dim Bufor(4096) As Byte
         Dim czytane As Integer
+        ' The decoder keeps a UTF-8 character that is split between two reads.
+        Dim Dekoder As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
+        Dim Znaki(System.Text.Encoding.UTF8.GetMaxCharCount(Bufor.Length)) As Char
 
         Try
             ms = New System.IO.MemoryStream(DaneOpis)
             Stru = New System.IO.Compression.DeflateStream(ms, System.IO.Compression.CompressionMode.Decompress, True)
             czytane = Stru.Read(Bufor, 0, Bufor.Length)
             While czytane <> 0
-                Wynik &= System.Text.Encoding.UTF8.GetString(Bufor, 0, czytane)
+                Wynik &= New String(Znaki, 0, Dekoder.GetChars(Bufor, 0, czytane, Znaki, 0))
                 czytane = Stru.Read(Bufor, 0, Bufor.Length)
             End While
             Stru.Close()

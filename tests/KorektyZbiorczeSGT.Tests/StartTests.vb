@@ -38,7 +38,7 @@ Public Class StartTests
         ZamknijProgram()
     End Sub
 
-    ' Złe hasło GT: Sfera się nie uruchamia, program pokazuje błąd i woła End (Form1.5); test przerywa program
+    ' Złe hasło GT: Sfera się nie uruchamia, program pokazuje błąd i woła End (Form1.WyborBazy); test przerywa program
     ' przy tym komunikacie, przed End.
     <Fact>
     Public Sub ZleHasloGT()

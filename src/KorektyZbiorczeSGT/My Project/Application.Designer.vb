@@ -15,7 +15,7 @@ Namespace My
             Me.EnableVisualStyles = True
             Me.SaveMySettingsOnExit = False
             Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
-            ' The program reads numbers with a decimal comma (Form1.2, 1.6, 1.7 turn "." into ","), as on a
+            ' The program reads numbers with a decimal comma (Form1 turns "." into "," before parsing), as on a
             ' Polish Windows; under another system culture (Mono takes it from LANG) that one is set here.
             Global.System.Threading.Thread.CurrentThread.CurrentCulture = New Global.System.Globalization.CultureInfo("pl-PL")
         End Sub

@@ -9,8 +9,8 @@
 --   sl_WalutaKurs      exchange rates: wk_Kurs = PLN for 1 unit of wk_Symbol (sl_Waluta.wl_Symbol) from day wk_Data;
 --                      PobierzKursWalutyWgParametrow takes the latest on or before the document date, none -> error
 --   dok__Dokument / dok_Pozycja columns for the Sfera stand-in's KFS (dok_Typ 14): dok_DoDokNrPelny, dok_DoDokDataWyst,
---                      ob_Lp, ob_Opis, ob_PrzyczynaKorektyId; split payment goes to dok_MechanizmPodzielonejPlatnosci (Form1.7 reads it)
---   vwZstSprzWgKhnt    documents joined with their lines; it leaves out the columns Form1.7 names unqualified
+--                      ob_Lp, ob_Opis, ob_PrzyczynaKorektyId; split payment goes to dok_MechanizmPodzielonejPlatnosci (Form1.WyliczKhObroty reads it)
+--   vwZstSprzWgKhnt    documents joined with their lines; it leaves out the columns Form1.WyliczKhObroty names unqualified
 --                      (dok_Uwagi, dok_MechanizmPodzielonejPlatnosci), or they would be ambiguous
 -- Seed (a new GT database): VAT rates 23, 8, 5, 0, zw (vat_Id 1-5); warehouse 1 'MAG'; currencies PLN (wl_Id 1, the base
 --   currency, the program takes 'PLN' as such) and EUR (wl_Id 2), both active; GT user 1 'Szef' password 'szef';

@@ -24,7 +24,7 @@ Partial Public Class Form1
         Dim Baza_OK As Boolean = True
 
         Dim DialogBazy As New fm_konfiguracja_bazy
-        Dim l As GT_Login
+        Dim fmLogowanie As GT_Login
 
         With DialogBazy
             ' If the dialog cannot initialise, the application ends here. DoEvents lets pending
@@ -78,11 +78,11 @@ Partial Public Class Form1
 
                 If Myconn.GTUserId <= 0 Or ZmianaBazy = True Then
                     'jesli ustalono login do bazy to znaczy ze ustalono to w SGTO - autoryzacja odbyla sie przy podawaniu loginu do bazy gdzie korzystano z danych uzytkownika w SGT ( w bazie )
-                    l = New GT_Login
-                    If l.Init(Myconn.SqlConn, Reg_Proj_XML, False, -1, "") Then
-                        l.ShowDialog(Me)
-                        If l.fmResult >= 0 Then
-                            l.UstawUzytkownikGT(Myconn)
+                    fmLogowanie = New GT_Login
+                    If fmLogowanie.Init(Myconn.SqlConn, Reg_Proj_XML, False, -1, "") Then
+                        fmLogowanie.ShowDialog(Me)
+                        If fmLogowanie.fmResult >= 0 Then
+                            fmLogowanie.UstawUzytkownikGT(Myconn)
                         Else
                             ZamknijSQL(Myconn.SqlConn)
                             Return False
@@ -326,11 +326,11 @@ Partial Public Class Form1
     ''' </summary>
     Friend Shared Function InsertWzorzezKFS(ByVal Konfiguracja As Boolean) As Boolean
         Dim Baza_OK As Boolean = True
-        Dim sWID, sIDP, sIDN As Integer
-        Dim sNazWzo_Wew, NazWyDr As Integer
+        Dim NaglowekId, WzorzecKWId, WzorzecKPId As Integer
+        Dim WzorzecPZId, WzorzecWZId As Integer
 
         Dim SqlParams(8) As SqlParameter
-        Dim IDN, IDP, IDW As Integer
+        Dim IDPliku, IDP, IDW As Integer
         Dim DtWzorzec As New DataTable
 
         Dim tran As SqlTransaction = Nothing
@@ -361,10 +361,10 @@ Partial Public Class Form1
             Plik = New FileInfo(PlikSciezkaProgramu)
             Dim st As FileStream = Plik.OpenRead   ' mamy teraz zainicjowany plik wzorca 
             Array.Resize(RptBin, CInt(Plik.Length))
-            sIDP = st.Read(RptBin, 0, CInt(Plik.Length))
+            Dim Przeczytano As Integer = st.Read(RptBin, 0, CInt(Plik.Length))
             ' A single Read that returns fewer bytes than the file length is reported as an error
             ' and not retried.
-            If Plik.Length <> sIDP Then
+            If Plik.Length <> Przeczytano Then
                 blad("Błąd odczytu pliku wzorca wydruków", Nothing, Nothing, Nothing)
                 Baza_OK = False
             End If
@@ -378,21 +378,19 @@ Partial Public Class Form1
             Try
                 ' Przypisanie domyslnego naglowka oraz wzorcow wydruków
 
-                sWID = -1 : sIDN = 0 : sIDP = 0 : sNazWzo_Wew = 0 : NazWyDr = 0
+                NaglowekId = -1 : WzorzecKPId = 0 : WzorzecKWId = 0 : WzorzecPZId = 0 : WzorzecWZId = 0
                 Dim SQLW As String
-                ' The variables do not match the column names: sIDN gets KP, sIDP gets KW,
-                ' sNazWzo_Wew gets PZ and NazWyDr gets WZ.
                 SQLW = "SELECT (SELECT TOP 1 wngl_id FROM dbo.wy_Naglowek WHERE wngl_TypNaglowka=1) as Naglowek, " + _
                         "(SELECT TOP 1wzd_WzorzecId FROM dbo.wy_WzDomyslny WHERE wzd_Typ=131) as KP, " + _
                            "(SELECT TOP 1 wzd_WzorzecId FROM dbo.wy_WzDomyslny WHERE wzd_Typ=132) as KW, " + NewLine(1)
                 SQLW += "(SELECT TOP 1 wzd_WzorzecId FROM dbo.wy_WzDomyslny WHERE wzd_Typ=128) As PZ, " + _
                            "(SELECT TOP 1 wzd_WzorzecId FROM dbo.wy_WzDomyslny WHERE wzd_Typ=121) As WZ"
                 If sql_Select(Myconn.SqlConn, True, DtWzorzec, SQLW, "Błąd odczytu danych domyślnych wzorców wydruku", Nothing, 1500, Nothing) AndAlso DtWzorzec.Rows.Count = 1 Then
-                    If Not IsDBNull(DtWzorzec.Rows(0)("Naglowek")) Then sWID = CInt(DtWzorzec.Rows(0)("Naglowek"))
-                    If Not IsDBNull(DtWzorzec.Rows(0)("KP")) Then sIDN = CInt(DtWzorzec.Rows(0)("KP"))
-                    If Not IsDBNull(DtWzorzec.Rows(0)("KW")) Then sIDP = CInt(DtWzorzec.Rows(0)("KW"))
-                    If Not IsDBNull(DtWzorzec.Rows(0)("PZ")) Then sNazWzo_Wew = CInt(DtWzorzec.Rows(0)("PZ"))
-                    If Not IsDBNull(DtWzorzec.Rows(0)("WZ")) Then NazWyDr = CInt(DtWzorzec.Rows(0)("WZ"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("Naglowek")) Then NaglowekId = CInt(DtWzorzec.Rows(0)("Naglowek"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("KP")) Then WzorzecKPId = CInt(DtWzorzec.Rows(0)("KP"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("KW")) Then WzorzecKWId = CInt(DtWzorzec.Rows(0)("KW"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("PZ")) Then WzorzecPZId = CInt(DtWzorzec.Rows(0)("PZ"))
+                    If Not IsDBNull(DtWzorzec.Rows(0)("WZ")) Then WzorzecWZId = CInt(DtWzorzec.Rows(0)("WZ"))
                 End If
 
                 ' The new ids are taken within the same transaction as the inserts.
@@ -400,7 +398,7 @@ Partial Public Class Form1
                 ' ID1 - WzID, ID2 - wwzID, NzWz - Typ wydruku ( nazwa ) , WZI - zawartosc pliku, ID3 - plik id 
                 IDW = tbl_insIdent_max_id(Myconn.SqlConn, "wy_Wzorzec", 1, tran)
                 IDP = tbl_insIdent_max_id(Myconn.SqlConn, "wy_WzPowiazany", 1, tran)
-                IDN = tbl_insIdent_max_id(Myconn.SqlConn, "wy_Plik", 1, tran)
+                IDPliku = tbl_insIdent_max_id(Myconn.SqlConn, "wy_Plik", 1, tran)
                 SqlParams(0) = New System.Data.SqlClient.SqlParameter("@ID1", IDW)
                 SqlParams(0).SqlDbType = SqlDbType.Int
                 SqlParams(1) = New System.Data.SqlClient.SqlParameter("@ID2", IDP)
@@ -411,20 +409,20 @@ Partial Public Class Form1
                 ' size.
                 SqlParams(3) = New System.Data.SqlClient.SqlParameter("@WZI", SqlDbType.Image, RptBin.Length)
                 SqlParams(3).Value = RptBin
-                SqlParams(4) = New System.Data.SqlClient.SqlParameter("@ID3", IDN)
+                SqlParams(4) = New System.Data.SqlClient.SqlParameter("@ID3", IDPliku)
                 SqlParams(4).SqlDbType = SqlDbType.Int
-                SqlParams(5) = New System.Data.SqlClient.SqlParameter("@KP", sIDN)
+                SqlParams(5) = New System.Data.SqlClient.SqlParameter("@KP", WzorzecKPId)
                 SqlParams(5).SqlDbType = SqlDbType.Int
-                SqlParams(6) = New System.Data.SqlClient.SqlParameter("@KW", sIDP)
+                SqlParams(6) = New System.Data.SqlClient.SqlParameter("@KW", WzorzecKWId)
                 SqlParams(6).SqlDbType = SqlDbType.Int
-                SqlParams(7) = New System.Data.SqlClient.SqlParameter("@WZ", NazWyDr)
+                SqlParams(7) = New System.Data.SqlClient.SqlParameter("@WZ", WzorzecWZId)
                 SqlParams(7).SqlDbType = SqlDbType.Int
-                SqlParams(8) = New System.Data.SqlClient.SqlParameter("@PZ", sNazWzo_Wew)
+                SqlParams(8) = New System.Data.SqlClient.SqlParameter("@PZ", WzorzecPZId)
                 SqlParams(8).SqlDbType = SqlDbType.Int
 
                 SQLW = "INSERT INTO dbo.[wy_Wzorzec] (wzw_Id,wzw_Typ,wzw_Zrodlo,wzw_Nazwa,wzw_TypPliku,wzw_IloscKopii,wzw_NaglowekRaportuId,wzw_UkladStrony) " + NewLine(1)
-                ' With no default header (sWID -1 or 0), NULL is written instead of an id.
-                SQLW += "   VALUES(@ID1,107,3,@NzWz,0,2," + If(sWID > 0, sWID.ToString, "NULL") + ",0) " + NewLine(1)
+                ' With no default header (NaglowekId -1 or 0), NULL is written instead of an id.
+                SQLW += "   VALUES(@ID1,107,3,@NzWz,0,2," + If(NaglowekId > 0, NaglowekId.ToString, "NULL") + ",0) " + NewLine(1)
                 SQLW += "INSERT INTO dbo.[wy_WzPowiazany] (wpw_Id,wpw_IdWzorca,wpw_DrukujKP,wpw_DrukujKW,wpw_DrukujPZ,wpw_DrukujWZ,wpw_LiczbaKopiiKP,wpw_LiczbaKopiiKW,wpw_LiczbaKopiiPZ,wpw_LiczbaKopiiWZ,wpw_IdWzorcaKP,wpw_IdWzorcaKW,wpw_IdWzorcaPZ,wpw_IdWzorcaWZ,wpw_DrukujPrzelew,wpw_LiczbaKopiiPrzelewu) " + NewLine(1)
                 ' Printing of KP, KW, PZ and WZ is switched off, but the default templates for
                 ' them are still linked.

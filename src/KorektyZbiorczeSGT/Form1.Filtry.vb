@@ -138,7 +138,7 @@ Partial Public Class Form1
 #End Region
 
     Private Sub dgv_dok_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles dgv_dok.CellFormatting
-        Dim tekort_tooltip = ""
+        Dim tekst_tooltip = ""
         If e.ColumnIndex = dgv_dok.Columns("flw").Index Then
             Dim dr As DataGridViewRow
             dr = dgv_dok.Rows(e.RowIndex)
@@ -150,12 +150,12 @@ Partial Public Class Form1
                     e.Value = FlagaImage(dgv_dok.Rows(e.RowIndex).Cells("flg_Numer").Value Mod 100)
                     ' A DBNull text becomes an empty tooltip here, because DBNull.ToString returns
                     ' an empty string.
-                    tekort_tooltip = dr.Cells("flg_Text").Value.ToString.Trim
+                    tekst_tooltip = dr.Cells("flg_Text").Value.ToString.Trim
                 End If
             End If
             ' This is set on every pass, so a row with a null, zero or negative flag gets an empty
             ' tooltip instead of keeping earlier text.
-            dr.Cells(e.ColumnIndex).ToolTipText = tekort_tooltip
+            dr.Cells(e.ColumnIndex).ToolTipText = tekst_tooltip
         End If
     End Sub
 

@@ -15,25 +15,25 @@ Partial Public Class Form1
 
     Friend Shared Sub DodajWydrukKFSWidok(Konfiguracja As Boolean)
 
-        Dim s(2) As String
+        Dim Zapytania(2) As String
 
         Dim ile As Integer = -1
         Dim dt As New DataTable
         Dim wzr As String = System.IO.Path.Combine(StartowyDir, "2014_KFS_zbiorcza_ralsaza.rpt")
-        s(0) = "If exists (Select * from sysobjects where id = object_id('dbo.ralsaza_KFSzbiorcze') and xtype = 'V') SELECT cast (1 as int) as OK ELSE SELECT cast (0 as int) as OK"
+        Zapytania(0) = "If exists (Select * from sysobjects where id = object_id('dbo.ralsaza_KFSzbiorcze') and xtype = 'V') SELECT cast (1 as int) as OK ELSE SELECT cast (0 as int) as OK"
         ' ile stays -1 if this check query fails, which skips both the view creation and the
         ' template step below. A result of 1 means the view already exists, so it is not rebuilt.
-        If sql_Select_Value(Myconn.SqlConn, True, ile, s(0), "OK") AndAlso ile < 1 Then
-            s(0) = "if exists (select * from sysobjects where id = object_id('dbo.ralsaza_KFSzbiorcze') and xtype = 'V') drop view dbo.ralsaza_KFSzbiorcze"
-            s(1) = "CREATE VIEW dbo.ralsaza_KFSzbiorcze AS " + NewLine(1)
+        If sql_Select_Value(Myconn.SqlConn, True, ile, Zapytania(0), "OK") AndAlso ile < 1 Then
+            Zapytania(0) = "if exists (select * from sysobjects where id = object_id('dbo.ralsaza_KFSzbiorcze') and xtype = 'V') drop view dbo.ralsaza_KFSzbiorcze"
+            Zapytania(1) = "CREATE VIEW dbo.ralsaza_KFSzbiorcze AS " + NewLine(1)
             ' For each document K, the view lists the distinct numbers of the documents linked to
             ' it in ralsaza_LogKomunikacji. FOR XML PATH('') joins those rows into one string,
             ' and STUFF removes its leading ", " separator.
-            s(1) += "SELECT dok_id, (SELECT DISTINCT STUFF ((SELECT ', '+dok_NrPelny FROM (SELECT DISTINCT dok_NrPelny FROM dbo.ralsaza_LogKomunikacji G LEFT JOIN dbo.dok__Dokument D ON D.dok_id=G.glg_iParam1 WHERE G.glg_PrgId=50 AND G.glg_Rodzaj=1 AND G.glg_Status=1 AND G.glg_DokId=K.dok_id) as B " + NewLine(1)
-            s(1) += "						  FOR XML PATH('')),1,2,''))  as SKorygowane  FROM dbo.dok__Dokument K"
-            ' ile becomes 1 only when the whole batch in s succeeds. The drop runs before the
-            ' create because CREATE VIEW fails if the name is already taken.
-            If sql_Exec(Myconn.SqlConn, True, s, "Błąd dodania widoku wydruku do bazy danych") Then ile = 1
+            Zapytania(1) += "SELECT dok_id, (SELECT DISTINCT STUFF ((SELECT ', '+dok_NrPelny FROM (SELECT DISTINCT dok_NrPelny FROM dbo.ralsaza_LogKomunikacji G LEFT JOIN dbo.dok__Dokument D ON D.dok_id=G.glg_iParam1 WHERE G.glg_PrgId=50 AND G.glg_Rodzaj=1 AND G.glg_Status=1 AND G.glg_DokId=K.dok_id) as B " + NewLine(1)
+            Zapytania(1) += "						  FOR XML PATH('')),1,2,''))  as SKorygowane  FROM dbo.dok__Dokument K"
+            ' ile becomes 1 only when the whole batch in Zapytania succeeds. The drop runs before
+            ' the create because CREATE VIEW fails if the name is already taken.
+            If sql_Exec(Myconn.SqlConn, True, Zapytania, "Błąd dodania widoku wydruku do bazy danych") Then ile = 1
         End If
         Try
             If ile = 1 Then
@@ -217,14 +217,14 @@ Partial Public Class Form1
     Private Sub check_program_version()
         ' Below the threshold the connection is closed and End stops the process at once, without
         ' the form's closing handlers.
-        If Myconn.GTWersja < 5700 Then
-            blad("Zbyt stara wersja Subiekta GT. Minimalna wymagana wersja to 1.57")
+        If Myconn.GTWersja < GTWersjaMin Then
+            blad("Zbyt stara wersja Subiekta GT. Minimalna wymagana wersja to " & TxWersjaMin)
             ZamknijSQL(Myconn.SqlConn)
             End
         End If
     End Sub
 
-    Private Sub fm_WyborPozycjiDodanie_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub Form1_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' F5 recalculates only after PrgInit is set, so it cannot run against a half-initialised
         ' form.
         If PrgInit = True Then
@@ -235,14 +235,14 @@ Partial Public Class Form1
     End Sub
 
     Friend Function LoadImagesFlagaStatus() As Boolean
-        Dim t As Boolean = True
-        Dim ii As Bitmap
+        Dim bStatus As Boolean = True
+        Dim ObrazFlag As Bitmap
         Try
-            ii = BitmapFromResource("flagi.bmp")
-            If Not ii Is Nothing Then
+            ObrazFlag = BitmapFromResource("flagi.bmp")
+            If Not ObrazFlag Is Nothing Then
                 ' Magenta is made transparent before slicing, so every cut tile keeps the
                 ' transparency.
-                ii.MakeTransparent(Color.Magenta)
+                ObrazFlag.MakeTransparent(Color.Magenta)
                 FlagaImage(0) = New Bitmap(20, 15)
                 Dim Lg As Graphics = Graphics.FromImage(FlagaImage(0))
                 Lg.FillRectangle(New SolidBrush(Color.White), 0, 0, 20, 15)
@@ -254,7 +254,7 @@ Partial Public Class Form1
                     FlagaImage(i) = New Bitmap(20, 15)
                     Dim g As Graphics = Graphics.FromImage(FlagaImage(i))
                     Dim clone As New Rectangle(i * 20, 0, 20, 15)
-                    g.DrawImage(ii, 0, 0, clone, GraphicsUnit.Pixel)
+                    g.DrawImage(ObrazFlag, 0, 0, clone, GraphicsUnit.Pixel)
                     g.Dispose()
                 Next
             Else
@@ -262,26 +262,26 @@ Partial Public Class Form1
             End If
         Catch ex As Exception
             blad("Błąd ładowania obrazków statusów/flag", ex)
-            t = False
+            bStatus = False
         End Try
 
 
         ' False comes back only when an exception was caught. A missing resource shows an error
         ' but still returns True.
-        Return t
+        Return bStatus
     End Function
     Private Function BitmapFromResource(nazwa As String) As Bitmap
         Dim BM As Bitmap = Nothing
         ' Manifest resource names carry the assembly name as a prefix, so "flagi.bmp" is looked up
         ' as "<assembly name>.flagi.bmp".
         nazwa = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & "." & nazwa
-        Dim resuorceStream As Stream
+        Dim resourceStream As Stream
         Try
             ' Image.FromStream needs its stream to stay open for the bitmap's lifetime, so the
             ' stream is not closed here. A missing or unreadable resource yields Nothing.
-            resuorceStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(nazwa)
-            If Not resuorceStream Is Nothing Then
-                BM = Image.FromStream(resuorceStream)
+            resourceStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(nazwa)
+            If Not resourceStream Is Nothing Then
+                BM = Image.FromStream(resourceStream)
             End If
         Catch ex As Exception
             BM = Nothing
@@ -304,7 +304,7 @@ Partial Public Class Form1
     End Sub
 
     Friend Sub WstepnyEnter(oKh As String, KhId_Wybranego As Integer) Handles GTIns.PoWstepnymWybraniuKhEnter
-        Dim prc As Decimal = -1, dt As New DataTable, sk As String = ""
+        Dim prc As Decimal = -1, dt As New DataTable, SQLstr As String = ""
         If KhId_Wybranego > 0 AndAlso OSF.KhManager.Istnieje(KhId_Wybranego) Then
             ZnalezionyKhId = KhId_Wybranego
             ZnalezionyKhNazwa = tx_GTnazwa.Text
@@ -317,27 +317,27 @@ Partial Public Class Form1
             ' The custom field is used only when konf.VInt7 is nonzero and above -10000. Otherwise
             ' the percentage and address are left unchanged.
             If konf.VInt7 > -10000 AndAlso konf.VInt7 <> 0 Then
-                For Each t As PolaWlasne In LSPolaKH
-                    If t.IDPola = konf.VInt7 Then
-                        sk = "SELECT " & t.PoleSQL & " as PolePrc, ISNULL (adr_Adres,'') as Adres, ISNULL (adr_Miejscowosc,'') as Miasto, ISNULL (adr_NIP,'') as NIP " & _
+                For Each Pw As PolaWlasne In LSPolaKH
+                    If Pw.IDPola = konf.VInt7 Then
+                        SQLstr = "SELECT " & Pw.PoleSQL & " as PolePrc, ISNULL (adr_Adres,'') as Adres, ISNULL (adr_Miejscowosc,'') as Miasto, ISNULL (adr_NIP,'') as NIP " & _
                              "FROM dbo.kh__kontrahent K LEFT JOIN dbo.adr__Ewid A ON (A.adr_IdObiektu=K.kh_id AND A.adr_TypAdresu=1) " & _
                              "LEFT JOIN dbo.pw_Dane P ON (P.pwd_IdObiektu=K.kh_id AND P.pwd_TypObiektu=-12) " & _
                              "WHERE K.kh_id=" & ZnalezionyKhId.ToString
                         Exit For
                     End If
                 Next
-                If Not String.IsNullOrEmpty(sk) Then
-                    If sql_Select(Myconn.SqlConn, True, dt, sk, "Błąd odczytu pola własnego kontrahenta z wielkością upustu") Then
+                If Not String.IsNullOrEmpty(SQLstr) Then
+                    If sql_Select(Myconn.SqlConn, True, dt, SQLstr, "Błąd odczytu pola własnego kontrahenta z wielkością upustu") Then
                         If dt.Rows.Count > 0 Then
-                            Dim tstr As String = ""
+                            Dim Prc_str As String = ""
                             If Not IsDBNull(dt.Rows(0).Item("PolePrc")) Then
                                 ' Dots become commas so TryParse succeeds under a comma-decimal
                                 ' culture, e.g. "12.5" becomes "12,5", which parses as 12.5.
-                                tstr = dt.Rows(0).Item("PolePrc").ToString.Replace(".", ",")
+                                Prc_str = dt.Rows(0).Item("PolePrc").ToString.Replace(".", ",")
                             End If
                             ' A value outside 0–100 or one that fails to parse leaves tx_prc as it
                             ' was.
-                            If Not String.IsNullOrEmpty(tstr) AndAlso Decimal.TryParse(tstr, prc) AndAlso prc >= 0 AndAlso prc <= 100 Then
+                            If Not String.IsNullOrEmpty(Prc_str) AndAlso Decimal.TryParse(Prc_str, prc) AndAlso prc >= 0 AndAlso prc <= 100 Then
                                 ' Shown with three decimals, e.g. 5 becomes "5,000" under a
                                 ' comma-decimal culture.
                                 tx_prc.Text = prc.ToString("0.000")
@@ -366,7 +366,7 @@ Partial Public Class Form1
     ''' warehouse, reason and service checks apply in both modes.
     ''' </summary>
     Private Sub bt_wylicz_Click(sender As Object, e As EventArgs) Handles bt_Wylicz.Click
-        Dim p As Decimal = 0
+        Dim prc As Decimal = 0
         If rb_KFSWieleKh.Checked AndAlso ch_Kh_Cecha_Wersja.Checked AndAlso opc_CechaKh.ZaznaczoneID.Length = 0 Then
             TipShowUni(lk_Kh_Cecha_Lista, ToolTip1, "Wybierz cechy", True, 1.5D)
             Exit Sub
@@ -417,7 +417,7 @@ Partial Public Class Form1
         End If
         ' The field accepts "." or "," and an optional "%", e.g. "7.5%" becomes "7,5", which
         ' parses as 7.5. The result must lie between 0 and 100 inclusive.
-        If String.IsNullOrEmpty(tx_prc.Text.Trim) OrElse Not Decimal.TryParse(tx_prc.Text.Replace(".", ",").Replace("%", ""), p) OrElse p < 0 OrElse p > 100 Then
+        If String.IsNullOrEmpty(tx_prc.Text.Trim) OrElse Not Decimal.TryParse(tx_prc.Text.Replace(".", ",").Replace("%", ""), prc) OrElse prc < 0 OrElse prc > 100 Then
             TipShowUni(tx_prc, ToolTip1, "Podaj prawidłową stawkę rabatu", True, 1.5D)
             Exit Sub
         End If

@@ -42,10 +42,10 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub CzyscLogSkasowaneKFS()
         Dim DT As New DataTable
-        Dim SQLstr, strKw As String
+        Dim SQLstr, StatusPoprzedni As String
         Dim bBlad As Boolean
         ' The current status text is saved here and restored at the end.
-        strKw = lb_status.Text
+        StatusPoprzedni = lb_status.Text
         lb_status.Text = "Czyszczenie logu korekt..."
         SS1.Refresh() : Application.DoEvents()
         Dim PoleSQL As String = ""
@@ -99,7 +99,7 @@ Partial Public Class Form1
             SQLstr &= "DELETE FROM dbo.ralsaza_LogKomunikacji WHERE glg_PrgId=50 AND glg_Rodzaj=1 AND glg_Status=1 AND glg_DokId NOT IN (SELECT dok_id FROM dbo.dok__Dokument)"
             sql_Exec(Myconn.SqlConn, True, SQLstr, "Błąd sprzątania po skasowanych korektach zbiorczych", Nothing, Nothing, 1500)
         End If
-        lb_status.Text = strKw
+        lb_status.Text = StatusPoprzedni
         SS1.Refresh() : Application.DoEvents()
 
     End Sub
@@ -152,7 +152,7 @@ Partial Public Class Form1
         Dim TypObiektu As Integer
         Dim ObiektId As Integer = -1
 
-        Dim blad, bStatus As Boolean
+        Dim blad As Boolean
         Dim SQLstr As String
         Dim DT As New DataTable
         If String.IsNullOrEmpty(PoleWSQL) Then Return False
@@ -259,7 +259,6 @@ Partial Public Class Form1
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Dim bStatus As Boolean = True
-        Dim Wybor_liczba_projekt As Integer
 
         If Environment.GetCommandLineArgs().Length > 0 Then
             ' If the path cannot be parsed, StartowyDir keeps its previous value.
@@ -365,11 +364,10 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Shared Function Init_Form()
-        Dim DT As New DataTable
+    Private Shared Function Init_Form() As Boolean
         Dim bStatus As Boolean
 
-        bStatus = sql_Select(Myconn.SqlConn, True, DTFlagiFS, "SELECT flg_Id, flg_Numer, flg_Text FROM dbo.fl__Flagi WHERE flg_IdGrupy=" & 4 & " ORDER BY flg_Text", "Błąd odczytu flag FS")
+        bStatus = sql_Select(Myconn.SqlConn, True, DTFlagiFS, "SELECT flg_Id, flg_Numer, flg_Text FROM dbo.fl__Flagi WHERE flg_IdGrupy=4 ORDER BY flg_Text", "Błąd odczytu flag FS")
         bStatus = sql_Select(Myconn.SqlConn, bStatus, DtKhCecha, "SELECT ckh_id, ckh_nazwa FROM dbo.sl_CechaKh ORDER BY ckh_nazwa", "Błąd odczytu cech kontrahentów")
         bStatus = sql_Select(Myconn.SqlConn, bStatus, DTKhGrupa, "SELECT grk_id, grk_nazwa FROM dbo.sl_GrupaKh ORDER BY grk_nazwa", "Błąd odczytu grup kontrahentów")
         bStatus = sql_Select(Myconn.SqlConn, bStatus, DtTwCecha, "SELECT ctw_id, ctw_nazwa FROM dbo.sl_CechaTw ORDER BY ctw_nazwa", "Błąd odczytu cech towarów")
@@ -386,7 +384,7 @@ Partial Public Class Form1
 
         ' Quotes are removed from the program path before its directory is taken. An empty result
         ' falls back to the current directory.
-        PlikPomocy = System.IO.Path.GetDirectoryName(Environment.GetCommandLineArgs()(0).Replace("""", "").Replace("""", "").Replace("""", "").Trim)
+        PlikPomocy = System.IO.Path.GetDirectoryName(Environment.GetCommandLineArgs()(0).Replace("""", "").Trim)
         If String.IsNullOrEmpty(PlikPomocy) Then PlikPomocy = Environment.CurrentDirectory
         PlikPomocy = IO.Path.Combine(PlikPomocy, "Instrukcja_do_KorektyZbiorczeSGT.pdf") ' Mono: "\" nie jest separatorem ścieżki
         ' Paths of 250 characters or more are reported and not opened.

@@ -33,8 +33,8 @@ Partial Public Class Form1
         Dim PoleWlasneOperLog As String
         Dim PozKorekty As InsERT.SuPozycjaKorekty
         Dim StawkaVAT As cStawkiVAT
-        Dim _tmpTekstDotyczyGrupa As String
-        Dim _NrDokumentuKorekty As String
+        Dim OpisPozycji As String
+        Dim NumeryKorygowanych As String
         Dim IdDokKorekty As Integer
         Dim TrybPLN As Boolean
         Dim WybranoDokumenty As Boolean
@@ -105,7 +105,7 @@ Partial Public Class Form1
         'TUTAJ MAMY FOR DO PRZEANLIZOWANIA TYCH WSYSTKICH SZCZEGOLOW
         GrupaTw = ch_KorektaGrupyTwarowe.Checked
         VPL = konf.VBool2
-        _NrDokumentuKorekty = ""
+        NumeryKorygowanych = ""
         ' With KoId of 0 the filter covers all buyers of the customer; with KoId > 0 it covers
         ' only that buyer's rows.
         Dim rows() As DataRow = DTObroty.Select("kh_Id=" + KhId.ToString + If(KoId > 0, " AND ko_id=" + KoId.ToString, ""))
@@ -211,7 +211,7 @@ Partial Public Class Form1
                     ListaDok.Add(New cNumeryDok(IdDok, row("dok_NrPelny").ToString))
                     ' Builds a comma list of corrected document numbers, e.g. "A" then "A,B", used
                     ' for the remarks.
-                    _NrDokumentuKorekty = _NrDokumentuKorekty + If(String.IsNullOrEmpty(_NrDokumentuKorekty), "", ",") + row("dok_NrPelny").ToString
+                    NumeryKorygowanych = NumeryKorygowanych + If(String.IsNullOrEmpty(NumeryKorygowanych), "", ",") + row("dok_NrPelny").ToString
                 End If
 
                 Dim GrupaTwId As Integer = row("tw_IdGrupa")
@@ -326,17 +326,17 @@ Partial Public Class Form1
                         PozKorekty.RabatProcent = 0
                         PozKorekty.CenaNettoPrzedRabatemPoKorekcie = StawkaVAT.vat_netto
                         PozKorekty.RabatProcentPoKorekcie = RabatPrc
-                        _tmpTekstDotyczyGrupa = ""
+                        OpisPozycji = ""
                         If GrupaTw Then
-                            _tmpTekstDotyczyGrupa = "Grupa: " + StawkaVAT.GrupaNazwa
+                            OpisPozycji = "Grupa: " + StawkaVAT.GrupaNazwa
                         End If
                         If VPL Then
-                            _tmpTekstDotyczyGrupa = _tmpTekstDotyczyGrupa + " za okres " + OpisOkresu
+                            OpisPozycji = OpisPozycji + " za okres " + OpisOkresu
                         End If
                         ' The description stays empty when group mode is off and konf.VBool2 is
                         ' false.
-                        If Not String.IsNullOrEmpty(_tmpTekstDotyczyGrupa) Then        'moze nie byc np test trybu PLN a nie zaznaczono odpowiedniegoparametru
-                            PozKorekty.Opis = _tmpTekstDotyczyGrupa
+                        If Not String.IsNullOrEmpty(OpisPozycji) Then        'moze nie byc np test trybu PLN a nie zaznaczono odpowiedniegoparametru
+                            PozKorekty.Opis = OpisPozycji
                         End If
                         PozKorekty.PrzyczynaKorektyId = cmdD_PrzyczynaKorekty.WybraneId
                     End If
@@ -345,7 +345,7 @@ Partial Public Class Form1
                 If konf.VBool1 Then
                     ' The remarks are cut to 500 characters, since many document numbers can make
                     ' the list long.
-                    oDok.Uwagi = Strings.Left("Korekta do: " + _NrDokumentuKorekty, 500)
+                    oDok.Uwagi = Strings.Left("Korekta do: " + NumeryKorygowanych, 500)
                 End If
                 oDok.Przelicz()
 

@@ -236,7 +236,6 @@ Partial Public Class Form1
         If konf.VInt7 > -10000 AndAlso konf.VInt7 <> 0 Then
             For Each PWl As PolaWlasne In LSPolaKH
                 If PWl.IDPola = konf.VInt7 Then
-                    Dim PoleSQL As String = PWl.PoleSQL
                     PolePrcKH = "SELECT " & PWl.PoleSQL & " as PolePrc FROM dbo.kh__kontrahent K LEFT JOIN dbo.pw_Dane P ON (P.pwd_IdObiektu=K.kh_id AND P.pwd_TypObiektu=-12) WHERE K.kh_id="
                     Exit For
                 End If

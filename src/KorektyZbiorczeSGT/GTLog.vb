@@ -206,7 +206,6 @@ Public Class GTLogDB
     End Function
 
     Private Function CompressOpisInfo(Opis As String) As Byte()
-        Dim Bufor(4096) As Byte
         Dim DaneOpis As Byte()
         Dim CompB As Byte()
         Dim MS As IO.MemoryStream
@@ -475,17 +474,17 @@ Public Class GTLogFile
     Public Function WyslijBlednyLog(TematEmail As String) As String
         Dim Wynik As String = ""
         Dim WyslacEmail As Boolean = False
-        Dim WysEncja As String = ""
+        Dim TrescLogu As String = ""
 
         For Each CLog As CLogInfo In LLogInfo
             If CLog.IsError Then
                 WyslacEmail = True
             End If
-            WysEncja &= Wspolne_RALSAZA.dt2str(CLog.DT, Wspolne_RALSAZA.Daty2StrEnum.Dt2StrPolska) & " " & CLog.Opis & System.Environment.NewLine
+            TrescLogu &= Wspolne_RALSAZA.dt2str(CLog.DT, Wspolne_RALSAZA.Daty2StrEnum.Dt2StrPolska) & " " & CLog.Opis & System.Environment.NewLine
         Next
 
         If WyslacEmail Then
-            Wynik = WyslijInfoEmail(WysEncja, TematEmail)
+            Wynik = WyslijInfoEmail(TrescLogu, TematEmail)
         End If
 
         Return Wynik

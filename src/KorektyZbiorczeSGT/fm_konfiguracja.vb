@@ -420,24 +420,24 @@ Public Class fm_konfiguracja
         Dim Transakcja As SqlClient.SqlTransaction = Nothing
         Try
             Transakcja = Form1.Myconn.SqlConn.BeginTransaction
-            Dim TwId As Integer
+            Dim PrzyczynaId As Integer
             Dim Zapytanie As String
 
             ' Takes the next free ID within the open transaction. A value of 0 or less skips the
             ' insert, and the transaction is rolled back below.
-            TwId = Wspolne_RALSAZA.tbl_insIdent_max_id(Form1.Myconn.SqlConn, "sl_PrzyczynaKorekty", 1, Transakcja)
-            If TwId > 0 Then
+            PrzyczynaId = Wspolne_RALSAZA.tbl_insIdent_max_id(Form1.Myconn.SqlConn, "sl_PrzyczynaKorekty", 1, Transakcja)
+            If PrzyczynaId > 0 Then
                 Zapytanie = "INSERT INTO dbo.sl_PrzyczynaKorekty" & " (" &
                        "pkr_Id," &
                        "pkr_Nazwa" &
                        ")" & " VALUES (" &
-                       TwId.ToString & "," &
+                       PrzyczynaId.ToString & "," &
                        "'Rabat za wykonany obrót')"
 
                 ' A failed insert sets the ID to -1, which routes to Rollback instead of Commit.
-                If Not Wspolne_RALSAZA.sql_Exec(Form1.Myconn.SqlConn, True, Zapytanie, "Bład dodania przyczyny korekty Rabat za wykonany obrót", Transakcja, Nothing, 1500) Then TwId = -1
+                If Not Wspolne_RALSAZA.sql_Exec(Form1.Myconn.SqlConn, True, Zapytanie, "Bład dodania przyczyny korekty Rabat za wykonany obrót", Transakcja, Nothing, 1500) Then PrzyczynaId = -1
 
-                If TwId > 0 Then
+                If PrzyczynaId > 0 Then
                     ' The cache is reloaded inside the same transaction, so it already sees the
                     ' uncommitted new row. If the commit is not reached, the cache may still list
                     ' a row that was rolled back.
@@ -445,7 +445,7 @@ Public Class fm_konfiguracja
                 End If
             End If
 
-            If TwId > 0 Then
+            If PrzyczynaId > 0 Then
 
                 Transakcja.Commit()
                 ' Set after any dictionary or field is created, so the caller knows dependent data
@@ -455,7 +455,7 @@ Public Class fm_konfiguracja
                 ' because the old item list does not contain it.
                 cmdD_PrzyczynaKorekty.Czysc()
                 cmdD_PrzyczynaKorekty.Dodaj(Form1.DTPrzyczynaKorekty, "pkr_id", "pkr_Nazwa", -2)
-                cmdD_PrzyczynaKorekty.WybierzOpcjeID(TwId)
+                cmdD_PrzyczynaKorekty.WybierzOpcjeID(PrzyczynaId)
 
                 Wspolne_RALSAZA.TipShowUni(lk_TworzPowodKorekty, ToolTip1, "Gotowe", True, 1.5D)
             Else
@@ -488,7 +488,7 @@ Public Class fm_konfiguracja
         Next
 
 
-        Dim SQLKWERNEDA_Zapytania(2) As String
+        Dim Zapytania(2) As String
         Dim IdPoczatkowyFlaga As Integer
 
 
@@ -524,7 +524,7 @@ Public Class fm_konfiguracja
                         IdPoczatkowyFlaga = Wspolne_RALSAZA.tbl_insIdent_max_id(Form1.Myconn.SqlConn, "fl__Flagi", 2, Transakcja)
                         If IdPoczatkowyFlaga > 0 Then
 
-                            SQLKWERNEDA_Zapytania(0) = "INSERT INTO dbo.fl__Flagi" & " (" &
+                            Zapytania(0) = "INSERT INTO dbo.fl__Flagi" & " (" &
                                    "flg_Id," &
                                    "flg_Numer," &
                                    "flg_Text," &
@@ -539,7 +539,7 @@ Public Class fm_konfiguracja
                                    "0" & "," &
                                    "'')"
 
-                            SQLKWERNEDA_Zapytania(1) = "INSERT INTO dbo.fl__Flagi" & " (" &
+                            Zapytania(1) = "INSERT INTO dbo.fl__Flagi" & " (" &
                                   "flg_Id," &
                                   "flg_Numer," &
                                   "flg_Text," &
@@ -554,7 +554,7 @@ Public Class fm_konfiguracja
                                   "0" & "," &
                                   "'')"
 
-                            If Not Wspolne_RALSAZA.sql_Exec(Form1.Myconn.SqlConn, True, SQLKWERNEDA_Zapytania, "Bład dodania flag własnych", Transakcja, Nothing, 1500) Then IdPoczatkowyFlaga = -1
+                            If Not Wspolne_RALSAZA.sql_Exec(Form1.Myconn.SqlConn, True, Zapytania, "Bład dodania flag własnych", Transakcja, Nothing, 1500) Then IdPoczatkowyFlaga = -1
 
                             If IdPoczatkowyFlaga > 0 Then
                                 ' Only group 4 rows go into the cache, so the combo and VInt5
@@ -678,31 +678,31 @@ Public Class fm_konfiguracja
         Dim Transakcja As SqlClient.SqlTransaction = Nothing
         Try
             Transakcja = Form1.Myconn.SqlConn.BeginTransaction
-            Dim TwId As Integer
+            Dim KategoriaId As Integer
             Dim Zapytanie As String
 
-            TwId = Wspolne_RALSAZA.tbl_insIdent_max_id(Form1.Myconn.SqlConn, "sl_Kategoria", 1, Transakcja)
-            If TwId > 0 Then
+            KategoriaId = Wspolne_RALSAZA.tbl_insIdent_max_id(Form1.Myconn.SqlConn, "sl_Kategoria", 1, Transakcja)
+            If KategoriaId > 0 Then
                 Zapytanie = "INSERT INTO dbo.sl_Kategoria" & " (" &
                        "kat_Id," &
                        "kat_Nazwa," &
                        "kat_Typ," &
                        "kat_Podtytul" &
                        ")" & " VALUES (" &
-                       TwId.ToString & "," &
+                       KategoriaId.ToString & "," &
                        "'Skorygowany'," &
                        "2," &
                        "'')"
 
-                If Not Wspolne_RALSAZA.sql_Exec(Form1.Myconn.SqlConn, True, Zapytanie, "Bład dodania kategorii Skorygowany", Transakcja, Nothing, 1500) Then TwId = -1
+                If Not Wspolne_RALSAZA.sql_Exec(Form1.Myconn.SqlConn, True, Zapytanie, "Bład dodania kategorii Skorygowany", Transakcja, Nothing, 1500) Then KategoriaId = -1
 
-                If TwId > 0 Then
+                If KategoriaId > 0 Then
                     ' The cache holds only type 2 categories, the same type as the inserted row.
                     Wspolne_RALSAZA.sql_Select(Form1.Myconn.SqlConn, True, Form1.DtKategorie, "SELECT kat_id, kat_Nazwa FROM dbo.sl_Kategoria WHERE kat_Typ=2 ORDER BY kat_Nazwa", Nothing, Transakcja, 1500, Nothing)
                 End If
             End If
 
-            If TwId > 0 Then
+            If KategoriaId > 0 Then
                 Transakcja.Commit()
 
                 ch_OznaczKategoria.Checked = True
@@ -710,7 +710,7 @@ Public Class fm_konfiguracja
 
                 cmbD_Kategoria.Czysc()
                 cmbD_Kategoria.Dodaj(Form1.DtKategorie, "kat_Id", "kat_Nazwa", -2)
-                cmbD_Kategoria.WybierzOpcjeID(TwId)
+                cmbD_Kategoria.WybierzOpcjeID(KategoriaId)
 
                 Wspolne_RALSAZA.TipShowUni(lk_TworzKategorie, ToolTip1, "Gotowe", True, 1.5D)
             Else

@@ -15,12 +15,10 @@ namespace KorektyZbiorczeSGT_COM
   SqlConnection mycon = null,
   string db = null)
         {
-            string result;
-            string temp;
+            string komunikat = "";
             bool pokaz_sql = true;
-            temp = "";
             // With a null description no dialog appears and an empty string is returned.
-            if (!((opis_par) == null))
+            if (opis_par != null)
             {
                 // A leading "~" is stripped and turns off the database details in the message; a
                 // lone "~" (length 1) is kept and shown as is.
@@ -29,11 +27,10 @@ namespace KorektyZbiorczeSGT_COM
                     opis_par = opis_par.Substring(1);
                     pokaz_sql = false;
                 }
-                temp = blad_opis(opis_par, ex, mycon, db, pokaz_sql);
-                Interaction.MsgBox(temp, MsgBoxStyle.Critical, "Eksport Dokumentów w formacie XML dla Fabrikam".Replace("_", " ").Trim());
+                komunikat = blad_opis(opis_par, ex, mycon, db, pokaz_sql);
+                Interaction.MsgBox(komunikat, MsgBoxStyle.Critical, "Eksport Dokumentów w formacie XML dla Fabrikam".Replace("_", " ").Trim());
             }
-            result = temp;
-            return result;
+            return komunikat;
         }
         public static void info(string opis_par)
         {
@@ -44,8 +41,7 @@ namespace KorektyZbiorczeSGT_COM
             string result = "";
             // IleRazy of 0 or below skips the loop and yields an empty string; 3 yields three line
             // breaks.
-            int loopTo = IleRazy - 1;
-            for (int i = 0; i <= loopTo; i++)
+            for (int i = 0; i < IleRazy; i++)
                 result = result + System.Environment.NewLine;
             return result;
         }
